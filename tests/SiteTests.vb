@@ -1,0 +1,58 @@
+' Drives the running site (./test.sh starts it and loads tests/data.sql) over HTTP, as a browser does.
+Public Class SiteTests
+    Private Const Site As String = "http://127.0.0.1:8080/Default.aspx"
+    Private ReadOnly Client As New HttpClient()
+
+    Private Function Fetch(request As HttpRequestMessage) As String
+        Dim response = Client.SendAsync(request).Result
+        Assert.Equal(HttpStatusCode.OK, response.StatusCode)
+        Assert.Equal("CP=""IDC DSP COR CURa ADMa OUR IND PHY ONL COM STA""", String.Join("", response.Headers.GetValues("P3P")))
+        Return response.Content.ReadAsStringAsync().Result
+    End Function
+
+    Private Function Browse(query As String) As String
+        Return Fetch(New HttpRequestMessage(HttpMethod.Get, Site & query))
+    End Function
+
+    ' The ids of the listed items, from their links.
+    Private Shared Function Listed(page As String) As String
+        Return String.Join(" ", Regex.Matches(page, "href='\w+/(\d+)'").Select(Function(m) m.Groups(1).Value))
+    End Function
+
+    Private Shared Function PageTotal(page As String) As String
+        Return Regex.Match(page, "<span id=""ListView1_Label1"">([^<]*)</span>").Groups(1).Value
+    End Function
+
+    <Fact>
+    Public Sub BrowseListsTheFirstTenWithPagerAndTotal()
+        Dim page = Browse("")
+        Assert.Equal("1 2 3 4 5 6 7 8 9 10", Listed(page))
+        Assert.Contains("ListView1$DataPager1$ctl00$ctl01", page)
+        Assert.Equal("&nbsp; of 25", PageTotal(page))
+        Assert.DoesNotContain("CheckBox1", page)
+    End Sub
+
+    <Fact>
+    Public Sub ChosenItemsAreListedAndNarrowedByProject()
+        Dim page = Browse("?IDC=3.7.11")
+        Assert.Equal("3 7 11", Listed(page))
+        Assert.Equal("", PageTotal(page))
+        Assert.Contains("id=""CheckBox1""", page)
+        Assert.Equal("3 7", Listed(Browse("?IDC=3.7.11&PROJECT=a@b")))
+    End Sub
+
+    <Fact>
+    Public Sub ChosenItemsMatchingAnyWordAreListed()
+        Assert.Equal("12 25", Listed(Browse("?IDC=3.7.12.25&searchString=map@brien")))
+    End Sub
+
+    <Fact>
+    Public Sub JunkBetweenIdsIsDropped()
+        Assert.Equal("2 4", Listed(Browse("?IDC=2.x4")))
+    End Sub
+
+    <Fact>
+    Public Sub UserAreasAreListedById()
+        Assert.Equal("1 2", Listed(Browse("?ID=1.2")))
+    End Sub
+End Class
