@@ -14,6 +14,26 @@ Public Class SiteTests
         Return Fetch(New HttpRequestMessage(HttpMethod.Get, Site & query))
     End Function
 
+    ' Posts the form back with the page's own state and the session cookie, as a browser does.
+    Private Function PostBack(page As String, fields As Dictionary(Of String, String)) As String
+        For Each name In {"__VIEWSTATE", "__EVENTVALIDATION"}
+            fields(name) = WebUtility.HtmlDecode(Regex.Match(page, "id=""" & name & """ value=""([^""]*)""").Groups(1).Value)
+        Next
+        Return Fetch(New HttpRequestMessage(HttpMethod.Post, Site) With {.Content = New FormUrlEncodedContent(fields)})
+    End Function
+
+    ' The form's fields as a browser sends them, with the Search button when it is pressed.
+    Private Shared Function Form(words As String, year As String, yearButton As String, orderButton As String, pressed As Boolean) As Dictionary(Of String, String)
+        Dim fields As New Dictionary(Of String, String) From {
+            {"DropDownList1", "title"}, {"TextBox1", words}, {"year", yearButton}, {"TextBox2", year}, {"order", orderButton}}
+        If pressed Then fields("Button1") = "Search"
+        Return fields
+    End Function
+
+    Private Function Search(words As String, year As String, yearButton As String, orderButton As String) As String
+        Return PostBack(Browse(""), Form(words, year, yearButton, orderButton, True))
+    End Function
+
     ' The ids of the listed items, from their links.
     Private Shared Function Listed(page As String) As String
         Return String.Join(" ", Regex.Matches(page, "href='\w+/(\d+)'").Select(Function(m) m.Groups(1).Value))
@@ -54,5 +74,31 @@ Public Class SiteTests
     <Fact>
     Public Sub UserAreasAreListedById()
         Assert.Equal("1 2", Listed(Browse("?ID=1.2")))
+    End Sub
+
+    <Fact>
+    Public Sub SearchMatchesAllWordsAfterTheYearNewestFirst()
+        Assert.Equal("24 22 20", Listed(Search("old@map", "1900", "RadioButton2", "RadioButton4")))
+    End Sub
+
+    <Fact>
+    Public Sub EmptySearchWithNonNumericYearListsEveryItemInOrder()
+        Assert.Equal("25 24 23 22 21 20 19 18 17 16", Listed(Search("", "abc", "RadioButton1", "RadioButton4")))
+    End Sub
+
+    <Fact>
+    Public Sub SearchPagesKeepTheSearch()
+        Dim page = Search("chart", "", "RadioButton1", "RadioButton3")
+        Assert.Equal("1 3 5 7 9 11 13 15 17 19", Listed(page))
+        Assert.Equal("&nbsp; of 13", PageTotal(page))
+        Dim pageTwo = Form("chart", "", "RadioButton1", "RadioButton3", False)
+        pageTwo("__EVENTTARGET") = "ListView1$DataPager1$ctl00$ctl01"
+        page = PostBack(page, pageTwo)
+        Assert.Equal("21 23 25", Listed(page))
+    End Sub
+
+    <Fact>
+    Public Sub SearchWithAQuoteListsItsMatches()
+        Assert.Equal("25", Listed(Search("O'Brien", "", "RadioButton1", "RadioButton3")))
     End Sub
 End Class
