@@ -64,7 +64,7 @@ Partial Public Class _Default
                 lastSQLWherePar = """ WHERE ""IDC"" IN (" & SafeIdList(IDC) & ") AND (" & fts & ") " & PROJECT & ""
                 SqlDataSource1.SelectCommand = "SELECT ""IDC"", ""CONTEXT"", ""THUMBNAIL"", ""TITLE"", ""PROVIDER"", ""CONTEXTG"", ""PROJECT""  FROM """ & System.Web.Configuration.WebConfigurationManager.AppSettings("tableName").ToString() & lastSQLWherePar & " LIMIT 50000"
             Else
-                If Request.QueryString("ID") <> Nothing Then
+                If Request.QueryString("ID") <> Nothing And Request.QueryString("User") = Nothing Then
                     Dim ID = Request.QueryString("ID")
                     ID = Replace(ID, ".", ",")
                     lastSQLWherePar = "WHERE gid IN (" & SafeIdList(ID) & ")"

@@ -77,6 +77,11 @@ Public Class SiteTests
     End Sub
 
     <Fact>
+    Public Sub UserAreasOfOneCollectionAreOnlyTheUsersOwn()
+        Assert.Equal("1", Listed(Browse("?ID=1.2&User=alice&Collection=c1")))
+    End Sub
+
+    <Fact>
     Public Sub SearchMatchesAllWordsAfterTheYearNewestFirst()
         Assert.Equal("24 22 20", Listed(Search("old@map", "1900", "RadioButton2", "RadioButton4")))
     End Sub
