@@ -48,8 +48,9 @@ Partial Public Class _Default
             If Request.QueryString("IDC") <> Nothing And Request.QueryString("searchString") = Nothing Then
                 Dim IDC As Object = Request.QueryString("IDC")
                 IDC = Replace(IDC, ".", ",")
-                lastSQLWherePar = """ WHERE ""IDC"" IN (" & SafeIdList(IDC) & ") " & PROJECT
-                SqlDataSource1.SelectCommand = "SELECT ""IDC"", ""CONTEXT"", ""THUMBNAIL"", ""TITLE"", ""PROVIDER"", ""CONTEXTG"", ""PROJECT""  FROM """ & System.Web.Configuration.WebConfigurationManager.AppSettings("tableName").ToString() & lastSQLWherePar & " LIMIT 50000"
+                lastSQLWherePar = " WHERE ""IDC"" IN (" & SafeIdList(IDC) & ") " & PROJECT
+                SqlDataSource1.SelectCommand = "SELECT ""IDC"", ""CONTEXT"", ""THUMBNAIL"", ""TITLE"", ""PROVIDER"", ""CONTEXTG"", ""PROJECT""  FROM """ & System.Web.Configuration.WebConfigurationManager.AppSettings("tableName").ToString() & """ " & lastSQLWherePar & " LIMIT 50000"
+                ViewState("lastSQLWherePar") = lastSQLWherePar
             ElseIf Request.QueryString("searchString") <> Nothing And Request.QueryString("IDC") <> Nothing Then
                 Dim IDC As Object = Request.QueryString("IDC")
                 IDC = Replace(IDC, ".", ",")
@@ -61,8 +62,9 @@ Partial Public Class _Default
                 For q = 1 To searchStrings.Length - 1
                     fts = fts & " OR fts @@ plainto_tsquery('simple', '" & SqlText(searchStrings(q)) & "')"
                 Next
-                lastSQLWherePar = """ WHERE ""IDC"" IN (" & SafeIdList(IDC) & ") AND (" & fts & ") " & PROJECT & ""
-                SqlDataSource1.SelectCommand = "SELECT ""IDC"", ""CONTEXT"", ""THUMBNAIL"", ""TITLE"", ""PROVIDER"", ""CONTEXTG"", ""PROJECT""  FROM """ & System.Web.Configuration.WebConfigurationManager.AppSettings("tableName").ToString() & lastSQLWherePar & " LIMIT 50000"
+                lastSQLWherePar = " WHERE ""IDC"" IN (" & SafeIdList(IDC) & ") AND (" & fts & ") " & PROJECT & ""
+                SqlDataSource1.SelectCommand = "SELECT ""IDC"", ""CONTEXT"", ""THUMBNAIL"", ""TITLE"", ""PROVIDER"", ""CONTEXTG"", ""PROJECT""  FROM """ & System.Web.Configuration.WebConfigurationManager.AppSettings("tableName").ToString() & """ " & lastSQLWherePar & " LIMIT 50000"
+                ViewState("lastSQLWherePar") = lastSQLWherePar
             Else
                 If Request.QueryString("ID") <> Nothing And Request.QueryString("User") = Nothing Then
                     Dim ID = Request.QueryString("ID")
@@ -79,6 +81,8 @@ Partial Public Class _Default
                     SqlDataSource1.SelectCommand = "SELECT ""IDC"", ""CONTEXT"", ""THUMBNAIL"", ""TITLE"", ""PROVIDER"", ""CONTEXTG"", ""PROJECT""  FROM """ & System.Web.Configuration.WebConfigurationManager.AppSettings("tableName").ToString() & """ " & lastSQLWherePar & " LIMIT 50000 "
                 End If
             End If
+            Session("lastSQLWherePar") = ViewState("lastSQLWherePar")
+            Session("lastSQLOrderPar") = ""
         Else
             SqlDataSource1.SelectCommand = "SELECT ""IDC"", ""CONTEXT"", ""THUMBNAIL"", ""TITLE"", ""PROVIDER"", ""CONTEXTG"", ""PROJECT""  FROM """ & System.Web.Configuration.WebConfigurationManager.AppSettings("tableName").ToString() & """ " & Session("lastSQLWherePar") & Session("lastSQLOrderPar") & " LIMIT 50000 "
         End If
@@ -136,6 +140,7 @@ Partial Public Class _Default
                 searchAreaWhere = " ro_to > " & stArea
             End If
         End If
+        lastSQLWherePar &= ViewState("lastSQLWherePar")
         If lastSQLWherePar.IndexOf("WHERE") > -1 Then
             If searchWhere <> "" Then
                 lastSQLWherePar = lastSQLWherePar & " AND " & searchWhere

@@ -14,12 +14,13 @@ Public Class SiteTests
         Return Fetch(New HttpRequestMessage(HttpMethod.Get, Site & query))
     End Function
 
-    ' Posts the form back with the page's own state and the session cookie, as a browser does.
+    ' Posts the form back to its action with the page's own state and the session cookie, as a browser does.
     Private Function PostBack(page As String, fields As Dictionary(Of String, String)) As String
         For Each name In {"__VIEWSTATE", "__EVENTVALIDATION"}
             fields(name) = WebUtility.HtmlDecode(Regex.Match(page, "id=""" & name & """ value=""([^""]*)""").Groups(1).Value)
         Next
-        Return Fetch(New HttpRequestMessage(HttpMethod.Post, Site) With {.Content = New FormUrlEncodedContent(fields)})
+        Dim action = New Uri(New Uri(Site), WebUtility.HtmlDecode(Regex.Match(page, "<form [^>]*action=""([^""]*)""").Groups(1).Value))
+        Return Fetch(New HttpRequestMessage(HttpMethod.Post, action) With {.Content = New FormUrlEncodedContent(fields)})
     End Function
 
     ' The form's fields as a browser sends them, with the Search button when it is pressed.
@@ -59,6 +60,15 @@ Public Class SiteTests
         Assert.Equal("", PageTotal(page))
         Assert.Contains("id=""CheckBox1""", page)
         Assert.Equal("3 7", Listed(Browse("?IDC=3.7.11&PROJECT=a@b")))
+    End Sub
+
+    <Fact>
+    Public Sub ChosenItemsStayChosenWhenSearchedAndPaged()
+        Assert.Equal("3 7", Listed(PostBack(Browse("?IDC=3.7.12"), Form("chart", "", "RadioButton1", "RadioButton3", True))))
+        Search("map", "", "RadioButton1", "RadioButton3")
+        Dim pageTwo = Form("", "", "RadioButton1", "RadioButton3", False)
+        pageTwo("__EVENTTARGET") = "ListView1$DataPager1$ctl00$ctl01"
+        Assert.Equal("11 12", Listed(PostBack(Browse("?IDC=1.2.3.4.5.6.7.8.9.10.11.12"), pageTwo)))
     End Sub
 
     <Fact>
