@@ -33,8 +33,7 @@ Partial Public Class _Default
         If Not IsPostBack Then
             Dim PROJECT = Request.QueryString("PROJECT")
             If PROJECT <> Nothing Then
-                Dim PROJECTS() As String = Nothing
-                PROJECTS = PROJECT.Split("@")
+                Dim PROJECTS() As String = PROJECT.Split("@")
                 PROJECT = ""
                 For q = 0 To PROJECTS.Length - 1
                     PROJECT = PROJECT & " ""PROJECT"" = '" & SqlText(PROJECTS(q)) & "' OR"
@@ -54,15 +53,14 @@ Partial Public Class _Default
             ElseIf Request.QueryString("searchString") <> Nothing And Request.QueryString("IDC") <> Nothing Then
                 Dim IDC As Object = Request.QueryString("IDC")
                 IDC = Replace(IDC, ".", ",")
-                Dim searchString As Object = Request.QueryString("searchString")
-                searchString = HttpUtility.UrlDecode(Request.QueryString("searchString").ToLower)
+                Dim searchString As Object = HttpUtility.UrlDecode(Request.QueryString("searchString").ToLower)
                 Dim searchStrings() As String
                 searchStrings = searchString.Split(New Char() {"@"c})
                 Dim fts As String = "fts @@ plainto_tsquery('simple', '" & SqlText(searchStrings(0)) & "')"
                 For q = 1 To searchStrings.Length - 1
                     fts = fts & " OR fts @@ plainto_tsquery('simple', '" & SqlText(searchStrings(q)) & "')"
                 Next
-                lastSQLWherePar = " WHERE ""IDC"" IN (" & SafeIdList(IDC) & ") AND (" & fts & ") " & PROJECT & ""
+                lastSQLWherePar = " WHERE ""IDC"" IN (" & SafeIdList(IDC) & ") AND (" & fts & ") " & PROJECT
                 SqlDataSource1.SelectCommand = "SELECT ""IDC"", ""CONTEXT"", ""THUMBNAIL"", ""TITLE"", ""PROVIDER"", ""CONTEXTG"", ""PROJECT""  FROM """ & System.Web.Configuration.WebConfigurationManager.AppSettings("tableName").ToString() & """ " & lastSQLWherePar & " LIMIT 50000"
                 ViewState("lastSQLWherePar") = lastSQLWherePar
             Else
@@ -130,7 +128,7 @@ Partial Public Class _Default
                 fts = fts & " AND " & fld & "_fts @@ plainto_tsquery('simple', '" & SqlText(searchStrings(q)) & "')"
             Next
 
-            searchWhere = "" & fts & ""
+            searchWhere = fts
         End If
 
         If stArea <> Nothing Then
