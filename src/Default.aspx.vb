@@ -45,15 +45,15 @@ Partial Public Class _Default
             End If
             CheckBox1.Visible = True
             If Request.QueryString("IDC") <> Nothing And Request.QueryString("searchString") = Nothing Then
-                Dim IDC As Object = Request.QueryString("IDC")
+                Dim IDC = Request.QueryString("IDC")
                 IDC = Replace(IDC, ".", ",")
                 lastSQLWherePar = " WHERE ""IDC"" IN (" & SafeIdList(IDC) & ") " & PROJECT
                 SqlDataSource1.SelectCommand = "SELECT ""IDC"", ""CONTEXT"", ""THUMBNAIL"", ""TITLE"", ""PROVIDER"", ""CONTEXTG"", ""PROJECT""  FROM """ & System.Web.Configuration.WebConfigurationManager.AppSettings("tableName").ToString() & """ " & lastSQLWherePar & " LIMIT 50000"
                 ViewState("lastSQLWherePar") = lastSQLWherePar
             ElseIf Request.QueryString("searchString") <> Nothing And Request.QueryString("IDC") <> Nothing Then
-                Dim IDC As Object = Request.QueryString("IDC")
+                Dim IDC = Request.QueryString("IDC")
                 IDC = Replace(IDC, ".", ",")
-                Dim searchString As Object = HttpUtility.UrlDecode(Request.QueryString("searchString").ToLower)
+                Dim searchString = HttpUtility.UrlDecode(Request.QueryString("searchString").ToLower)
                 Dim searchStrings() As String
                 searchStrings = searchString.Split(New Char() {"@"c})
                 Dim fts As String = "fts @@ plainto_tsquery('simple', '" & SqlText(searchStrings(0)) & "')"
@@ -88,17 +88,17 @@ Partial Public Class _Default
 
     End Sub
     Public Function tooLongString1(ByVal TITLE As String) As String
-        If TITLE.ToString.Length > 30 Then
-            Return Left(TITLE.ToString, 30) + "..."
+        If TITLE.Length > 30 Then
+            Return Left(TITLE, 30) + "..."
         Else
-            Return TITLE.ToString
+            Return TITLE
         End If
     End Function
     Public Function tooLongString2(ByVal TITLE As String) As String
-        If TITLE.ToString.Length > 60 Then
-            Return Left(TITLE.ToString, 60) + "..."
+        If TITLE.Length > 60 Then
+            Return Left(TITLE, 60) + "..."
         Else
-            Return TITLE.ToString
+            Return TITLE
         End If
     End Function
     Protected Sub SqlDataSource1_Selected(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.SqlDataSourceStatusEventArgs) Handles SqlDataSource1.Selected
