@@ -115,10 +115,10 @@ Partial Public Class _Default
     End Sub
     Protected Sub Button1_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Button1.Click
         Dim searchString = TextBox1.Text
-        Dim stArea As Integer = CInt(Val(TextBox2.Text))
-        Dim year = RadioButton1.Checked
+        Dim searchYear As Integer = CInt(Val(TextBox2.Text))
+        Dim beforeYear = RadioButton1.Checked
         Dim searchWhere = ""
-        Dim searchAreaWhere = ""
+        Dim searchYearWhere = ""
         If searchString.Length > 0 Then
             Dim fld = DropDownList1.SelectedValue
             Dim searchStrings() As String
@@ -131,31 +131,31 @@ Partial Public Class _Default
             searchWhere = fts
         End If
 
-        If stArea <> Nothing Then
-            If year Then
-                searchAreaWhere = " ro_from < " & stArea
+        If searchYear <> Nothing Then
+            If beforeYear Then
+                searchYearWhere = " ro_from < " & searchYear
             Else
-                searchAreaWhere = " ro_to > " & stArea
+                searchYearWhere = " ro_to > " & searchYear
             End If
         End If
         lastSQLWherePar &= ViewState("lastSQLWherePar")
         If lastSQLWherePar.IndexOf("WHERE") > -1 Then
             If searchWhere <> "" Then
                 lastSQLWherePar = lastSQLWherePar & " AND " & searchWhere
-                If searchAreaWhere <> "" Then
-                    lastSQLWherePar = lastSQLWherePar & " AND " & searchAreaWhere
+                If searchYearWhere <> "" Then
+                    lastSQLWherePar = lastSQLWherePar & " AND " & searchYearWhere
                 End If
-            ElseIf searchAreaWhere <> "" Then
-                lastSQLWherePar = lastSQLWherePar & " AND " & searchAreaWhere
+            ElseIf searchYearWhere <> "" Then
+                lastSQLWherePar = lastSQLWherePar & " AND " & searchYearWhere
             End If
         Else
             If searchWhere <> "" Then
                 lastSQLWherePar = lastSQLWherePar & " WHERE " & searchWhere
-                If searchAreaWhere <> "" Then
-                    lastSQLWherePar = lastSQLWherePar & " AND " & searchAreaWhere
+                If searchYearWhere <> "" Then
+                    lastSQLWherePar = lastSQLWherePar & " AND " & searchYearWhere
                 End If
-            ElseIf searchAreaWhere <> "" Then
-                lastSQLWherePar = lastSQLWherePar & " WHERE " & searchAreaWhere
+            ElseIf searchYearWhere <> "" Then
+                lastSQLWherePar = lastSQLWherePar & " WHERE " & searchYearWhere
             End If
         End If
 
